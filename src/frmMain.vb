@@ -75,11 +75,11 @@ Partial Friend Class frmMain
         ' The image file is looked for first in the startup folder, then in its parent. Only if
         ' both fail is a black buffer drawn.
         Try 'PEGAR O BITMAP - \BIN\ OU \..\BIN\ ??
-            b = System.Drawing.Image.FromFile(Application.StartupPath & "\source.bmp")
+            b = System.Drawing.Image.FromFile(Application.StartupPath & "/source.bmp")
             System.Diagnostics.Debug.WriteLine("Bitmap carregado (APP.PATH)")
         Catch
             Try
-                b = System.Drawing.Image.FromFile(Application.StartupPath & "\..\source.bmp")
+                b = System.Drawing.Image.FromFile(Application.StartupPath & "/../source.bmp")
                 System.Diagnostics.Debug.WriteLine("Bitmap carregado (\..\BIN)")
             Catch
                 'Criando
