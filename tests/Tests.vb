@@ -112,12 +112,12 @@ Module Tests
         f.DrawSnow()
         Check(b.GetPixel(10, 20).ToArgb = White, "the settled pixel stays white")
 
-        Place(0, 10, 30)
-        b.SetPixel(9, 31, Color.Red) : b.SetPixel(10, 31, Color.Red)
-        For tick = 1 To 11
-            If Snow(0).Y = 30 Then f.DrawSnow()
-        Next
-        Check(Snow(0).X = 11 AndAlso Snow(0).Y = 31, "blocked below and left, it moves down-right")
+        ' At the right side drifting can't reach the free cell: only the down-right step can.
+        Dim w As Integer = b.Width - 1
+        Place(0, w - 1, 30)
+        b.SetPixel(w - 2, 31, Color.Red) : b.SetPixel(w - 1, 31, Color.Red)
+        For tick = 1 To 11 : f.DrawSnow() : Next
+        Check(Snow(0).X = w AndAlso Snow(0).Y = 31, "blocked below and left, it moves down-right")
         f.Close()
     End Sub
 
@@ -141,8 +141,10 @@ Module Tests
 
     Sub ClosingStopsTimer()
         Dim f As New frmMain
+        Dim running As Boolean = True
+        AddHandler f.Closing, Sub(sender, e) running = f.Timer1.Enabled
         f.Show()
         f.Close()
-        Check(Not f.Timer1.Enabled, "closing stops the timer")
+        Check(Not running, "closing stops the timer")
     End Sub
 End Module
