@@ -122,10 +122,10 @@ Module Tests
     End Sub
 
     Sub ClickStartsAgain()
-        Dim f As frmMain = Shown(), path As String = Environment.GetEnvironmentVariable("PATH")
-        Dim stubs As String = IO.Path.GetFullPath(IO.Path.Combine(Application.StartupPath, "../../../../stubs"))
+        Dim f As frmMain = Shown(), searched As String = Environment.GetEnvironmentVariable("PATH")
+        Dim stubs As String = Path.GetFullPath(Path.Combine(Application.StartupPath, "../../../../stubs"))
         Try
-            For Each browser In {"", stubs & ":" & path} ' without IExplore.exe, then with the stand-in
+            For Each browser In {"", stubs & ":" & searched} ' without IExplore.exe, then with the stand-in
                 Environment.SetEnvironmentVariable("PATH", browser)
                 Buffer(f).SetPixel(10, 20, Color.White)
                 For i = 0 To MAXP : Place(i, 5, 5) : Next
@@ -134,7 +134,7 @@ Module Tests
                 Check(Array.FindAll(Snow, Function(p) p.X <> 5 OrElse p.Y <> 5).Length > MAXP \ 2, "the click scatters the particles")
             Next
         Finally
-            Environment.SetEnvironmentVariable("PATH", path)
+            Environment.SetEnvironmentVariable("PATH", searched)
         End Try
         f.Close()
     End Sub
