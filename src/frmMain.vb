@@ -73,7 +73,8 @@ Partial Friend Class frmMain
         Randomize()
 
         ' The image file is looked for first in the startup folder, then in its parent. Only if
-        ' both fail is a black buffer drawn.
+        ' both fail is a black buffer drawn. A click calls this again, so the old buffer is released first.
+        If Not b Is Nothing Then b.Dispose()
         Try 'PEGAR O BITMAP - \BIN\ OU \..\BIN\ ??
             b = System.Drawing.Image.FromFile(Application.StartupPath & "/source.bmp")
             System.Diagnostics.Debug.WriteLine("Bitmap carregado (APP.PATH)")
@@ -126,6 +127,7 @@ Partial Friend Class frmMain
 
         'Cria o Graphics p/ o Form
 
+        If Not g Is Nothing Then g.Dispose()
         g = Me.CreateGraphics()
 
         ' The timer starts last, because DrawSnow needs b, g and the particles already set up.
