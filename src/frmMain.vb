@@ -258,11 +258,9 @@ nextone:
     End Sub
 
     Private Sub frmMain_Closing(ByVal eventSender As System.Object, ByVal eventArgs As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
-        Dim Cancel As Integer = eventArgs.Cancel
         ' The timer is stopped before g is disposed, so no tick draws with disposed graphics.
         Timer1.Enabled = False
         g.Dispose()
-        eventArgs.Cancel = Cancel
     End Sub
 
     Private Sub Timer1_Tick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Timer1.Tick
