@@ -279,10 +279,8 @@ nextone:
     End Sub
 
     Private Sub tocasom()
-        Dim strApp As String
-        strApp = Application.StartupPath
         ' The sound plays in the background, so loading continues while it plays.
-        My.Computer.Audio.Play(strApp & "\jingle.wav")
+        My.Computer.Audio.Play(Application.StartupPath & "\jingle.wav")
     End Sub
 
 End Class
