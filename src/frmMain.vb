@@ -85,13 +85,13 @@ Partial Friend Class frmMain
             Catch
                 'Criando
                 b = New Bitmap(ClientRectangle.Width + 1, ClientRectangle.Height + 1)
-                Dim A As Integer
-                Dim C As Integer
-                For A = 0 To b.Height - 1
-                    For C = 0 To b.Width - 1
-                        b.SetPixel(C, A, Color.Black)
-                    Next C
-                Next A
+                Dim y As Integer
+                Dim x As Integer
+                For y = 0 To b.Height - 1
+                    For x = 0 To b.Width - 1
+                        b.SetPixel(x, y, Color.Black)
+                    Next x
+                Next y
 
                 System.Diagnostics.Debug.WriteLine("BITMAP CRIADO")
             End Try
