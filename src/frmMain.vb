@@ -149,7 +149,8 @@ Partial Friend Class frmMain
 
         'Apaga cada Partícula e a plota na nova posição
         For iParticle = 0 To MAXP
-            ' Each particle is erased before any is plotted, so a moving particle leaves no trail.
+            ' Each particle is erased at its old position just before it is plotted at the new one, so
+            ' a moving particle leaves no trail.
             b.SetPixel(Snow(iParticle).oldX, Snow(iParticle).oldY, TheBlackPixel)
             b.SetPixel(Snow(iParticle).X, Snow(iParticle).Y, Color.White)
         Next
